@@ -1,0 +1,4 @@
+Public Enum TipoLicencaEnum As Integer
+    Trial = 0
+    Full = 1
+End Enum
