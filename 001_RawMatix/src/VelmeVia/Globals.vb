@@ -61,7 +61,7 @@ Public Module Globals
     Public NotInheritable Class PictureDispConverter
 
         'IPictureDisp GUID
-        Private Shared iPictureDispGuid As Guid = GetType(stdole.IPictureDisp).GUID
+        Private Shared iPictureDispGuid As System.Guid = GetType(stdole.IPictureDisp).GUID
 
         ''' <summary>Convert Drawing.Icon to stdole.IPictureDisp.</summary>
         Public Shared Function ToIPictureDisp(ByVal icon As Drawing.Icon) As stdole.IPictureDisp
@@ -142,7 +142,7 @@ Public Module Globals
         <Runtime.InteropServices.DllImport("OleAut32.dll", EntryPoint:="OleCreatePictureIndirect", ExactSpelling:=True, PreserveSig:=False)>
         Private Shared Function OleCreatePictureIndirect(
          <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.AsAny)> ByVal picdesc As Object,
-         ByRef iid As Guid,
+         ByRef iid As System.Guid,
          <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.Bool)> ByVal fOwn As Boolean) _
          As stdole.IPictureDisp
         End Function
