@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 Imports Inventor
-Imports VelmeVia_Server
+Imports RawMatix_Server
 Imports stdole
 Imports System.Drawing
 Imports Newtonsoft.Json
@@ -29,6 +29,9 @@ Namespace VelmeVia.VelmeViaApp
         Private WithEvents btnActionConfig As ButtonDefinition
         Private WithEvents btnInfo As ButtonDefinition
         Private WithEvents btnRegister As ButtonDefinition
+
+        ' Reads the licence once, soon after load
+        Private m_timer As System.Timers.Timer
 
 #End Region
 
@@ -83,6 +86,43 @@ Namespace VelmeVia.VelmeViaApp
 #End Region
 
 #Region "Implementação de Interface Obrigatória"
+
+        ''' <summary>
+        ''' Called by Inventor when it loads the add-in. Creates the buttons and hooks the events;
+        ''' the ribbon controls are added only the first time, later loads keep them. The licence
+        ''' is read by the timer, off Inventor's thread.
+        ''' </summary>
+        Public Sub Activate(ByVal AddInSiteObject As Inventor.ApplicationAddInSite, ByVal FirstTime As Boolean) Implements Inventor.ApplicationAddInServer.Activate
+
+            ' Inicializa o objeto Inventor Application.
+            g_inventorApplication = AddInSiteObject.Application
+
+            ' Cria os botões sem ícones
+            With g_inventorApplication.CommandManager.ControlDefinitions
+                btnActionConfig = .AddButtonDefinition("Edit Database", "RawMatix_EditDatabase", CommandTypesEnum.kShapeEditCmdType, AddInClientID)
+                btnInfo = .AddButtonDefinition("Info", "RawMatix_Info", CommandTypesEnum.kQueryOnlyCmdType, AddInClientID)
+                btnRegister = .AddButtonDefinition("Register", "RawMatix_Register", CommandTypesEnum.kQueryOnlyCmdType, AddInClientID)
+            End With
+            AddHandler btnActionConfig.OnExecute, AddressOf actionConfig_OnExecute
+            AddHandler btnInfo.OnExecute, AddressOf action_Info
+            AddHandler btnRegister.OnExecute, AddressOf action_Register
+
+            ' Eventos da interface e dos documentos
+            m_uiEvents = g_inventorApplication.UserInterfaceManager.UserInterfaceEvents
+            AddHandler m_uiEvents.OnResetRibbonInterface, AddressOf m_uiEvents_OnResetRibbonInterface
+            AddHandler g_inventorApplication.ApplicationEvents.OnDocumentChange, AddressOf OnDocumentChange
+            AddHandler g_inventorApplication.ApplicationEvents.OnActivateDocument, AddressOf OnOnActivateDocument
+            AddHandler g_inventorApplication.ApplicationEvents.OnSaveDocument, AddressOf OnSaveDocument
+
+            If FirstTime Then
+                AddToUserInterface()
+            End If
+
+            m_timer = New System.Timers.Timer(1000) With {.AutoReset = False}
+            AddHandler m_timer.Elapsed, AddressOf OnTimedEvent
+            m_timer.Start()
+
+        End Sub
 
         ' Essa função é chamada pelo Inventor quando o add-in não está mais ativado.
         ' O AddIn será descarregado e melhorado imediatamente após essa chamada.
@@ -234,7 +274,7 @@ Namespace VelmeVia.VelmeViaApp
                                                 ' The shared ServerLicencas is replaced, not
                                                 ' updated, so only windows opened afterwards see the
                                                 ' new instance.
-                                                VariaveisGeral.ServerLicencas = New VelmeVia_Server.Class_Server(ModuloFuncoes.VersaoApp(), VariaveisGeral.InfoInvApp)
+                                                VariaveisGeral.ServerLicencas = New RawMatix_Server.Class_Server(ModuloFuncoes.VersaoApp(), VariaveisGeral.InfoInvApp)
                                                 If VariaveisGeral.ServerLicencas.UsuarioAtivo.TipoLicenca = 1 Then
                                                     Me.btnRegister.Enabled = False
                                                 Else
