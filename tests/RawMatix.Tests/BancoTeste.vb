@@ -31,7 +31,7 @@ Public MustInherit Class BancoTeste
         Cliente = New FirebaseClient(New FirebaseConfig With {.BasePath = endereco})
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         Banco.Parar()
     End Sub
 End Class
