@@ -39,6 +39,14 @@ Namespace Inventor
             Return item
         End Function
 
+        ''' <summary>Puts a new item last; throws when its name is taken, as Inventor does.</summary>
+        Protected Function AddNew(item As T) As T
+            If Items.Any(Function(i) Key(i) = Key(item)) Then
+                Throw New ArgumentException($"{Key(item)} is already there.")
+            End If
+            Return Add(item)
+        End Function
+
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
             Return Items.GetEnumerator()
         End Function

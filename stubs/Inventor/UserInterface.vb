@@ -21,10 +21,7 @@ Namespace Inventor
                                             Optional ClientId As String = "", Optional DescriptionText As String = "",
                                             Optional ToolTipText As String = "", Optional StandardIcon As Object = Nothing,
                                             Optional LargeIcon As Object = Nothing) As ButtonDefinition
-            If Items.Any(Function(d) d.InternalName = InternalName) Then
-                Throw New ArgumentException($"{InternalName} is already defined.")
-            End If
-            Return Add(New ButtonDefinition(DisplayName, InternalName) With {.ClientId = ClientId})
+            Return AddNew(New ButtonDefinition(DisplayName, InternalName) With {.ClientId = ClientId})
         End Function
     End Class
 
@@ -113,10 +110,7 @@ Namespace Inventor
         Public Overloads Function Add(DisplayName As String, InternalName As String, ClientId As String,
                                       Optional TargetTab As String = "", Optional InsertBeforeTargetTab As Boolean = False,
                                       Optional Contextual As Boolean = False) As RibbonTab
-            If Items.Any(Function(t) t.InternalName = InternalName) Then
-                Throw New ArgumentException($"{InternalName} is already a tab.")
-            End If
-            Return Add(New RibbonTab(DisplayName, InternalName))
+            Return AddNew(New RibbonTab(DisplayName, InternalName))
         End Function
     End Class
 
@@ -140,10 +134,7 @@ Namespace Inventor
 
         ''' <summary>Throws when InternalName is taken; a new panel goes last.</summary>
         Public Overloads Function Add(DisplayName As String, InternalName As String, ClientId As String) As RibbonPanel
-            If Items.Any(Function(p) p.InternalName = InternalName) Then
-                Throw New ArgumentException($"{InternalName} is already a panel.")
-            End If
-            Return Add(New RibbonPanel(DisplayName, InternalName))
+            Return AddNew(New RibbonPanel(DisplayName, InternalName))
         End Function
     End Class
 
