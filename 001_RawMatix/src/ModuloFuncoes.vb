@@ -140,6 +140,10 @@ Module ModuloFuncoes
 
                     Dim ListaChapas As ObservableCollection(Of ModelMP) = ReadJSON()
 
+                    ' A part never given a sheet, such as a new one, has no attribute set and is
+                    ' left untouched.
+                    If Not PecaAtiva.AttributeSets.NameIsUsed("RawMatix") Then Exit Sub
+
                     Dim IDattSet As Object = PecaAtiva.AttributeSets.Item("RawMatix").Item("ID").Value
 
                     ' The part's stored ID is matched against Codigo. With no match, the part is

@@ -58,8 +58,9 @@ Public Class AddInTests
         Global.My.Settings.ModelConfigProps = JsonConvert.SerializeObject(modelos)
     End Sub
 
+    ''' <summary>With codigo Nothing the part is like a new one, with no "RawMatix" attribute set.</summary>
     Private Shared Sub MarcarPeca(peca As PartDocument, codigo As String)
-        peca.AttributeSets.Add("RawMatix").Add("ID", ValueTypeEnum.kStringType, codigo)
+        If codigo IsNot Nothing Then peca.AttributeSets.Add("RawMatix").Add("ID", ValueTypeEnum.kStringType, codigo)
         peca.PropertySets.Item(4).Item("Descricao").Value = "antes"
     End Sub
 
@@ -78,11 +79,12 @@ Public Class AddInTests
     <InlineData("esboco ativo")>
     <InlineData("codigo fora do catalogo")>
     <InlineData("outro subtipo")>
+    <InlineData("peca nova")>
     Public Sub SalvarDeixaPecaComoEstava(caso As String)
         GravarCatalogoEModelos()
         Dim peca As PartDocument = If(caso = "outro subtipo", Bloco, Chapa)
         peca.SketchActive = (caso = "esboco ativo")
-        MarcarPeca(peca, If(caso = "codigo fora do catalogo", "XX-9", "CH-2"))
+        MarcarPeca(peca, If(caso = "peca nova", Nothing, If(caso = "codigo fora do catalogo", "XX-9", "CH-2")))
         Ativar()
 
         App.SaveDocument(peca)
