@@ -138,6 +138,9 @@ Public Class PainelEdit
                 itemAtualizado.Largura = painel.txtLargura.Text
                 itemAtualizado.Comprimento = painel.txtComprimento.Text
                 itemAtualizado.Unidade = painel.cmbUnidade.Text
+            Else
+                ' With no row selected the dialog ran in add mode, so the entered item is added.
+                ListaBD.Add(painel.ItemDB)
             End If
             ' Resetting the source forces the grid to rebuild its rows and show the edited fields.
             dtBanco.ItemsSource = Nothing
