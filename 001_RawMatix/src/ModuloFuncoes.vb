@@ -324,6 +324,7 @@ Module ModuloFuncoes
             ' Waits at most 5 seconds. Any exception, including a timeout, returns False.
             request.Timeout = 5000
             Dim response As WebResponse = request.GetResponse()
+            response.Close()
             Return True
 
         Catch ex As Exception
