@@ -4,7 +4,6 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Forms
 Imports RawMatix
-Imports The000_RawMatix
 
 Namespace RawMatix
 ''' <summary>
