@@ -58,15 +58,14 @@ Namespace VelmeVia.VelmeViaApp
             End If
         End Sub
 
-        Private Sub OnOnActivateDocument(ByVal DocumentObject As Inventor._Document, ByVal BeforeOrAfter As Inventor.EventTimingEnum, ByVal Context As Inventor.NameValueMap, ByRef HandlingCode As Inventor.HandlingCodeEnum)
+        Private Sub OnActivateDocument(ByVal DocumentObject As Inventor._Document, ByVal BeforeOrAfter As Inventor.EventTimingEnum, ByVal Context As Inventor.NameValueMap, ByRef HandlingCode As Inventor.HandlingCodeEnum)
 
             ' Only the after-timing notification changes the button state; the before call leaves
             ' it as it was.
             If BeforeOrAfter = EventTimingEnum.kAfter Then
-                Dim teste As Inventor.Document = DocumentObject
                 ' The configuration button is enabled only when the document subtype ID equals
                 ' this exact string; every other subtype disables it.
-                If teste.DocumentSubType.DocumentSubTypeID <> "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}" Then
+                If DocumentObject.DocumentSubType.DocumentSubTypeID <> "{9C464203-9BAE-11D3-8BAD-0060B0CE6BB4}" Then
                     btnActionConfig.Enabled = False
                 Else
                     btnActionConfig.Enabled = True
@@ -111,7 +110,7 @@ Namespace VelmeVia.VelmeViaApp
             m_uiEvents = g_inventorApplication.UserInterfaceManager.UserInterfaceEvents
             AddHandler m_uiEvents.OnResetRibbonInterface, AddressOf m_uiEvents_OnResetRibbonInterface
             AddHandler g_inventorApplication.ApplicationEvents.OnDocumentChange, AddressOf OnDocumentChange
-            AddHandler g_inventorApplication.ApplicationEvents.OnActivateDocument, AddressOf OnOnActivateDocument
+            AddHandler g_inventorApplication.ApplicationEvents.OnActivateDocument, AddressOf OnActivateDocument
             AddHandler g_inventorApplication.ApplicationEvents.OnSaveDocument, AddressOf OnSaveDocument
 
             If FirstTime Then
