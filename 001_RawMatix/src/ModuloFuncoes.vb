@@ -103,8 +103,6 @@ Module ModuloFuncoes
                 Length = PecaAtiva.InventorDocument.UnitsOfMeasure.GetStringFromValue(w,
                                                                            PecaAtiva.InventorDocument.UnitsOfMeasure.LengthUnits)
             End If
-
-            Dim units As UnitsTypeEnum = PecaAtiva.InventorDocument.UnitsOfMeasure.LengthUnits
         End If
 
         Return {Width, Length}
@@ -291,7 +289,7 @@ Module ModuloFuncoes
         ' Both values round-trip through the current culture, so the decimal separator stays
         ' consistent on both sides.
         Dim RegVersion As Double = Double.Parse(Version.ToString, Current)
-        Dim ReadVersion As Double = Double.Parse(VersionReg.ToString, Current)
+        Dim ReadVersion As Double = Double.Parse(VersionReg, Current)
 
         ' Returns True only when the given version is strictly greater than the installed one.
         ' Equal versions return False.

@@ -26,7 +26,7 @@ Public Module Globals
 
             ' Wraps the GUID in braces, e.g. 7a784852-e0db-4400-b4b0-d90b04402efd becomes
             ' {7a784852-e0db-4400-b4b0-d90b04402efd}.
-            clientId = "{" + guidAttribute.Value.ToString() + "}"
+            clientId = "{" + guidAttribute.Value + "}"
         Catch
         End Try
 
