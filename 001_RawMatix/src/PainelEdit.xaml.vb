@@ -206,14 +206,14 @@ Public Class PainelEdit
     ''' only then are the settings saved. If any step throws, Save is not reached.
     ''' </summary>
     Private Sub btnImport_Click(sender As Object, e As RoutedEventArgs) Handles btnImport.Click
-        Dim saveFileDialog As New OpenFileDialog()
-        saveFileDialog.Filter = "JSON files (*.json)|*.json"
-        saveFileDialog.FilterIndex = 2
-        saveFileDialog.RestoreDirectory = True
+        Dim openFileDialog As New OpenFileDialog()
+        openFileDialog.Filter = "JSON files (*.json)|*.json"
+        openFileDialog.FilterIndex = 2
+        openFileDialog.RestoreDirectory = True
 
-        If saveFileDialog.ShowDialog() = DialogResult.OK Then
+        If openFileDialog.ShowDialog() = DialogResult.OK Then
             ' Caminho do arquivo
-            Dim caminhoArquivo As String = saveFileDialog.FileName
+            Dim caminhoArquivo As String = openFileDialog.FileName
 
             Try
                 ' Ler o conteúdo do arquivo como uma string
