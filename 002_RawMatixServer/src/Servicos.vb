@@ -150,15 +150,13 @@ Public Class Servicos
     End Function
 
     Public Sub EditarInfo(info As Class_Info)
-        ClasseSP.Cliente.Set(Of Class_Info)($"{NoInfo}", info)
+        ClasseSP.Cliente.Set(Of Class_Info)(NoInfo, info)
     End Sub
 
     Public Function ColetarInfo() As Class_Info
         Try
             Dim retorno As FireSharp.Response.FirebaseResponse = Me.ClasseSP.Cliente.Get(NoInfo)
-            Dim RetornoInfo As New Class_Info
-            RetornoInfo = retorno.ResultAs(Of Class_Info)()
-            Return RetornoInfo
+            Return retorno.ResultAs(Of Class_Info)()
         Catch ex As Exception
             Return Nothing
         End Try
