@@ -14,7 +14,7 @@ Module ModuloFuncoes
 
     Function VersaoApp() As String
 
-        '###############PEGAR AS VERSÃ•ES DO SOFTWARE ##################
+        '###############PEGAR AS VERSÕES DO SOFTWARE ##################
         '													############
         Dim thisAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         Dim AssemblyVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(thisAssembly.Location)
@@ -27,7 +27,7 @@ Module ModuloFuncoes
     End Function
 
     Function ReadJSON() As ObservableCollection(Of ModelMP)
-        'LÃª o banco de dados e converte para ObservableCollection de ModelMP
+        'Lê o banco de dados e converte para ObservableCollection de ModelMP
 
         Dim L_ListaChapas As New ObservableCollection(Of ModelMP)
         Dim DataBase_MP As String = My.Settings.DatabaseChapas
@@ -46,7 +46,7 @@ Module ModuloFuncoes
     End Function
 
     Sub WriteJSON(ListaChapas As ObservableCollection(Of ModelMP))
-        'Escreve o arquivo JSON com as configuraÃ§Ãµes de atualizaÃ§Ã£o
+        'Escreve o arquivo JSON com as configurações de atualização
 
         Try
 
@@ -74,7 +74,7 @@ Module ModuloFuncoes
     End Sub
 
     Function MedidaChapa(PecaAtiva As PartDocument) As String()
-        'Retorna as dimensÃµes da peÃ§a organizando comprimento x largura
+        'Retorna as dimensões da peça organizando comprimento x largura
 
         Dim Width As String = ""
         Dim Length As String = ""
@@ -202,7 +202,7 @@ Module ModuloFuncoes
     End Sub
 
     Function LoadModelConfigProps() As ModelConfigProps
-        'Carrega as configuraÃ§Ãµes salvas nas configuraÃ§Ãµes gerais do usuÃ¡rio
+        'Carrega as configurações salvas nas configurações gerais do usuário
 
 
         Dim JsonString As String = My.Settings.ModelConfigProps
@@ -279,9 +279,9 @@ Module ModuloFuncoes
     End Function
 
     Function HasUpdate(Version As Double) As Boolean
-        'Verifica se estÃ¡ com o update mais recente instalado, retorn True caso o Update esteja disponÃ­vel
+        'Verifica se está com o update mais recente instalado, retorn True caso o Update esteja disponível
 
-        'RÃ© gistro mais recente da versÃ£o
+        'Ré gistro mais recente da versão
         Dim VersionReg As String = $"{VersaoApp.Split(".").First}{VersaoApp.Split(".")(1)}{DecimalBuild(VersaoApp.Split(".")(2))}"
 
         Dim Current As CultureInfo = CultureInfo.CurrentCulture
@@ -302,7 +302,7 @@ Module ModuloFuncoes
     End Function
 
     Function DecimalBuild(Build As String) As Double
-        'Retorna o valor para formar uma versÃ£o
+        'Retorna o valor para formar uma versão
 
         Dim Current As CultureInfo = CultureInfo.CurrentCulture
 
@@ -326,7 +326,7 @@ Module ModuloFuncoes
             Return True
 
         Catch ex As Exception
-            ' Se ocorrer uma exceÃ§Ã£o, significa que o link nÃ£o estÃ¡ disponÃ­vel
+            ' Se ocorrer uma exceção, significa que o link não está disponível
             Return False
         End Try
     End Function
@@ -339,7 +339,7 @@ Module ModuloFuncoes
             Dim dt1 As DateTime = DateTime.Parse(data1, Current)
             Dim dt2o As DateTime = DateTime.Parse(data2, Current)
 
-            ' Calcular a diferenÃ§a entre as datas
+            ' Calcular a diferença entre as datas
             Dim diferenca As TimeSpan = dt2o.Date - dt1.Date
             ' Time of day is ignored and the order of the dates does not matter.
             Return Math.Abs(diferenca.Days)

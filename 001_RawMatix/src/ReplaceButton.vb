@@ -1,7 +1,7 @@
 Imports Inventor
 Namespace RawMatix
 Module ReplaceButton
-    '################  BOTÃ•ES PERSONALIZADOS ########################################
+    '################  BOTÕES PERSONALIZADOS ########################################
     '################################################################################
     '################################################################################
 
@@ -46,7 +46,7 @@ Module ReplaceButton
         'OnExecute das janelas, passar a janela por parametro na janela escolhida
         Dim janela = New JanelaGeral(850, 600)
 
-        'chamar o Rameworkpara abrir quais abas terÃ£o que ser abertas
+        'chamar o Framework para abrir quais abas terão que ser abertas
         Dim raw = New RawMatix(janela.win)
         janela.win.ResizeMode = Windows.ResizeMode.NoResize
         ' The window is modal and fixed in size. This call blocks until the user closes it.
